@@ -417,6 +417,64 @@ Namespace Visibility_Portal_RG
 
 
         End Function
+        ''' <summary>
+        ''' A control with its tag manager. The poll event starts set, so tags are read as soon as
+        ''' the reader connects.
+        ''' </summary>
+        Public Shared Function Create() As M5eControl
+            Return New M5eControl() With {.mTagMgr = TagManager.Create()}
+        End Function
+
+        ''' <summary>
+        ''' The serial number wins when both it and the COM port are set.
+        ''' </summary>
+        Public Sub ApplyConfiguration(ByVal Config As App.RFIDConfiguration)
+            If (Not String.IsNullOrEmpty(Config.SerialNumber)) Then
+                Me.SerialNumber = Config.SerialNumber
+            Else
+                Me.ComPort = Config.ComPort
+            End If
+            Me.TxPower = Config.TxPower_dBm
+        End Sub
+
+        Public Sub Connect()
+            Me.Start()
+        End Sub
+
+        Public Sub Disconnect()
+            Me.ShutDown(5000)
+        End Sub
+
+        ''' <summary>
+        ''' Drops the reader connection; the thread connects again with the settings applied after
+        ''' this call.
+        ''' </summary>
+        Public Sub Reset()
+            Me.mMercuryComm.Dispose()
+        End Sub
+
+        ''' <summary>
+        ''' Forgets the tags seen so far, so tags still in the field are reported again.
+        ''' </summary>
+        Public Sub ClearObservedTags()
+            Me.mTagMgr = TagManager.Create()
+        End Sub
+
+        Public Sub DoPowerOnRepeaterRd(ByVal TimeOut_ms As Integer)
+            Me.StartReadTag(TimeOut_ms)
+        End Sub
+
+        Public Function DoPowerOffRepeaterRd(ByVal Timeout_ms As Integer) As Boolean
+            Return Me.StopReadTagWithWait(Timeout_ms)
+        End Function
+
+        ''' <summary>
+        ''' The last error of InitializeReader, Nothing once connected.
+        ''' </summary>
+        Public Property LastErrMsg As String
+        Public Property PowerRampStartupDelay As Integer
+        Public Property MaxAntCheckRetries As Integer
+
         Protected Overrides Sub ThreadMain()
             Dim nWaitRet As Integer = WaitHandle.WaitTimeout
             Dim aryWaitHandles() As WaitHandle = New WaitHandle() {Me.StopEvent, Me.mCommandQueue.WaitHandle, Me.mPollReaderEvent}
@@ -596,6 +654,7 @@ Namespace Visibility_Portal_RG
 
 
             End If
+            Me.LastErrMsg = sErrMsg
             ' The short sleep, added to the 5 second StopEvent wait, paces the retries when no
             ' reader can be opened.
             If (Not String.IsNullOrEmpty(sErrMsg)) Then

@@ -224,6 +224,13 @@ Public Class SystemManager
         PostSysEvent(SysEventCode.HostIPAddressChanged)
     End Sub
 
+    ''' <summary>
+    ''' The reader forgets the tags it has seen, so tags still in the field are observed again.
+    ''' </summary>
+    Public Sub ClearObservedTags()
+        mReaderCtrl.ClearObservedTags()
+    End Sub
+
     Public Sub ProductionClear()
         mCurProdCount = 0
         WriteProductionCount(0)
@@ -276,7 +283,7 @@ Public Class SystemManager
 
         mSysEventQueue = New BlockingQueue(Of SysEvent)(MaxMsgHistoryCount)
 
-        ReadProductionCount(0)
+        ReadProductionCount(mCurProdCount)
 
         mReaderCtrl = M5eControl.Create()
         mReaderCtrl.ApplyConfiguration(App.Configuration.RFID)

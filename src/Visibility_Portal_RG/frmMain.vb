@@ -284,7 +284,7 @@ Public Class frmMain
         Dim readerpower As Double
         Dim globalrfidtags As Boolean
 
-        optionsForm = New frmOptions(whereTo, mySysMgr.Reader)
+        optionsForm = New frmOptions(whereTo, mySysMgr.M5eCtrl)
 
         Try
             readerpower = App.Configuration.OptionsReaderPower
@@ -296,15 +296,15 @@ Public Class frmMain
             Dim Result As DialogResult = optionsForm.ShowDialog()
 
             If String.Compare(fullmountpointname, App.Configuration.OptionsUSBMountPoint, True) <> 0 Then
-                mySysMgr.InitializeReader()
+                mySysMgr.SetRFIDConfigurationChanged()
             End If
 
             If (readerpower <> App.Configuration.OptionsReaderPower) OrElse (globalrfidtags <> App.Configuration.OptionsRFIDCAT1) Then
-                mySysMgr.InitializeReader()
+                mySysMgr.SetRFIDConfigurationChanged()
             End If
 
             If String.Compare(friendlymountpointname, App.Configuration.OptionsFriendlyMounPoint, True) <> 0 Then
-                mySysMgr.RefreshMountPoint()
+                mySysMgr.SetRFIDConfigurationChanged()
             End If
 
         Finally
@@ -402,20 +402,20 @@ Public Class frmMain
     End Sub
 
     Private Sub mySysMgr_EventProcessed(asystate As SystemManager.RunState, syse As SystemManager.SysEvent)
-        Select Case syse.EventType
-            Case SystemManager.SysEventType.AuthenticationSucceeded
+        Select Case syse.EventCode
+            Case SystemManager.SysEventCode.AuthenticationChanged
                 HandleAuthChange(CType(syse.Data, AuthenticationReply))
 
-            Case SystemManager.SysEventType.StationChanged
+            Case SystemManager.SysEventCode.StationLogOnChanged
                 HandlStationLogOnChange(CType(syse.Data, Station))
 
-            Case SystemManager.SysEventType.TagObserved
+            Case SystemManager.SysEventCode.TagObserved
                 HandleTagObserved(CType(syse.Data, TagObservation))
 
-            Case SystemManager.SysEventType.CoreStateChanged
+            Case SystemManager.SysEventCode.HostStatusChanged
                 UpdateCoreStatus(CBool(syse.Data))
 
-            Case SystemManager.SysEventType.ReaderStateChanged
+            Case SystemManager.SysEventCode.RFIDStatusChanged
                 UIUpdateReaderState(CBool(syse.Data))
         End Select
     End Sub

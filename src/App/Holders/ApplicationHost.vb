@@ -64,7 +64,7 @@ Friend NotInheritable Class ApplicationHost
     End Sub
 
     Protected Overrides Sub OnCreateMainForm()
-        Me.MainForm = New Forms.MainForm()
+        Me.MainForm = New Global.Visibility_Portal_RG.frmMain()
     End Sub
     Protected Overrides Sub OnCreateSplashScreen()
     End Sub

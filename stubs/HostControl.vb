@@ -25,7 +25,7 @@ Namespace NorthernApex.CabineTRACK.Omega
         Private mConnected As Boolean
         Private mStationNumber As Integer
 
-        ''' <summary>The last status the station sent: online, running, reader connected.</summary>
+        ''' <summary>The last status the station sent.</summary>
         Public Property LastStatus As Boolean()
 
         Public Sub New(ByVal StationIP As String, ByVal HostIP As String, ByVal Reason As String)
@@ -77,8 +77,12 @@ Namespace NorthernApex.CabineTRACK.Omega
             Return True
         End Function
 
-        Public Sub UpdateStatus(ByVal Online As Boolean, ByVal Running As Boolean, ByVal ReaderConnected As Boolean)
-            LastStatus = New Boolean() {Online, Running, ReaderConnected}
+        ''' <summary>Records the station's status. A report of the reader alone (StationStatus
+        ''' False) saying it is connected again is answered, while the link is up, by the host
+        ''' confirming the link, so a station that went back to Idle resumes.</summary>
+        Public Sub UpdateStatus(ByVal StationStatus As Boolean, ByVal Running As Boolean, ByVal ReaderConnected As Boolean)
+            LastStatus = New Boolean() {StationStatus, Running, ReaderConnected}
+            If mConnected AndAlso Not StationStatus AndAlso ReaderConnected Then RaiseEvent ConnectionStatusChanged(Me, True)
         End Sub
 
         Public Function GetStation(ByVal StationNumber As Integer, ByRef Found As Station) As Boolean

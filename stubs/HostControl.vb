@@ -62,7 +62,7 @@ Namespace NorthernApex.CabineTRACK.Omega
             End If
             Dim Entry() As String = FindStation(Function(Fields) Fields(0) = mStationIP)
             If Entry Is Nothing Then
-                RaiseEvent AuthenticationChanged(Me, New AuthenticationReply With {.IsDenied = True})
+                RaiseEvent AuthenticationChanged(Me, New AuthenticationReply With {.IsDenied = True, .IsAnonymous = True})
                 Return
             End If
             mStationNumber = CInt(Entry(1))

@@ -38,11 +38,12 @@ Namespace NorthernApex.Threading
             Return mStopEvent
         End Function
 
-        ''' <summary>Signals the worker to stop and waits up to Timeout_ms for it to end (0: no wait).</summary>
+        ''' <summary>Signals the worker to stop and waits up to Timeout_ms for it to end; 0 waits
+        ''' until it has ended.</summary>
         Public Function ShutDown(ByVal Timeout_ms As Integer) As WaitHandle
             mStopEvent.Set()
-            If mThread IsNot Nothing AndAlso Timeout_ms > 0 AndAlso Thread.CurrentThread IsNot mThread Then
-                mThread.Join(Timeout_ms)
+            If mThread IsNot Nothing AndAlso Thread.CurrentThread IsNot mThread Then
+                mThread.Join(If(Timeout_ms > 0, Timeout_ms, Timeout.Infinite))
             End If
             Return mStopEvent
         End Function

@@ -35,8 +35,6 @@ Namespace NorthernApex.CabineTRACK.Omega
         Public Property Epc As EPCEncoding
         Public Property Tag As EPCEncoding
         Public Property Tid As String
-        Public Property Antenna As Integer
-        Public Property Type As ObservationType
         Public Property Timestamp As DateTime
         Public Property StationNumber As Integer
     End Class
@@ -46,7 +44,7 @@ Namespace NorthernApex.CabineTRACK.Omega
         Public Shared Property Deployment As String = "Portal"
 
         Public Shared Function CreateOmegaTag(ByVal Deployment As String, ByVal Tag As EPCEncoding, ByVal Location As Integer, ByVal Tid As String, ByVal Zone As Integer, ByVal Antenna As Integer, ByVal Type As TagObservation.ObservationType) As TagObservation
-            Return New TagObservation With {.Epc = Tag, .Tag = Tag, .Tid = Tid, .Antenna = Antenna, .Type = Type, .Timestamp = DateTime.Now}
+            Return New TagObservation With {.Epc = Tag, .Tag = Tag, .Tid = Tid, .Timestamp = DateTime.Now}
         End Function
     End Class
 

@@ -7,8 +7,6 @@ Namespace App
     ''' Program-wide state: where the data lives and the station's configuration.
     ''' </summary>
     Public Module AppModule
-        Public Const ConfigFileName As String = "VisibilityPortalConfig.xml"
-
         ''' <summary>1 marks the first run of the program (ApplicationHost.IsInitialRun).</summary>
         Public DesignMode As Integer = 0
 
@@ -48,6 +46,8 @@ Namespace App
 
     Public Class PortalConfiguration
         Inherits AppConfiguration
+
+        Private Const ConfigFileName As String = "VisibilityPortalConfig.xml"
 
         Public Shared ReadOnly Property FilePath As String
             Get

@@ -94,7 +94,9 @@ Namespace NorthernApex.RFID.ThingMagic
 End Namespace
 
 Namespace NorthernApex.RFID.ThingMagic.FTDI
-    ''' <summary>FTDI USB serial access. No USB device exists here, so none is ever found.</summary>
+    ''' <summary>FTDI USB serial access. An attached USB reader is a reader file named
+    ''' "serial number.usb" in the program's folder, in the same line format as MercuryComm's
+    ''' COM-port reader file.</summary>
     Public NotInheritable Class FTDI
         Public Enum Data_Bits
             BITS_8 = 8
@@ -114,18 +116,31 @@ Namespace NorthernApex.RFID.ThingMagic.FTDI
     End Class
 
     Public Class FTDIUSBConnection
+        Private Const DeviceExtension As String = ".usb"
         Public ReadOnly SerialNumber As String
 
         Private Sub New(ByVal SerialNumber As String)
             Me.SerialNumber = SerialNumber
         End Sub
 
+        ''' <summary>The reader file that stands for this device.</summary>
+        Friend ReadOnly Property DevicePath As String
+            Get
+                Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, SerialNumber & DeviceExtension)
+            End Get
+        End Property
+
+        ''' <summary>The first attached device, in ordinal order of the file names.</summary>
         Public Shared Function GetFirstAvailableDevice(ByVal VendorId As UInteger, ByRef Device As FTDI.DeviceInfo) As Boolean
-            Device = Nothing
-            Return False
+            Dim Names As New List(Of String)
+            For Each FilePath As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*" & DeviceExtension)
+                Names.Add(Path.GetFileName(FilePath))
+            Next
+            Names.Sort(StringComparer.Ordinal)
+            Device = If(Names.Count = 0, Nothing, New FTDI.DeviceInfo With {.SerialNumber = Path.GetFileNameWithoutExtension(Names(0))})
+            Return Device IsNot Nothing
         End Function
 
-        ''' <summary>A connection object that never opens: no FTDI device is attached.</summary>
         Public Shared Function GetUSBConnection(ByVal SerialNumber As String, ByVal BaudRate As Integer, ByVal DataBits As FTDI.Data_Bits, ByVal Parity As FTDI.Parity, ByVal StopBits As FTDI.Stop_Bits) As FTDIUSBConnection
             Return New FTDIUSBConnection(SerialNumber)
         End Function

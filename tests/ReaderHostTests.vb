@@ -15,6 +15,44 @@ Public Class ReaderHostTests
             Assert.Equal(New String() {PortalRun.Tag1, PortalRun.Tag2}, Run.Epcs.ToArray())
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ShutDownAsExitDoesItEndsTheManagerAndTheReader()
+        Dim Run As New PortalRun(PortalRun.Tag1 & " E2003412013AFF00")
+        Assert.True(PortalRun.WaitFor(Function() Run.EpcCount() = 1))
+        Run.Manager.ShutDown(0)
+        Assert.False(Run.Manager.IsRunning)
+        Assert.False(Run.Manager.M5eCtrl.IsRunning)
+        Run.Dispose()
+    End Sub
+End Class
+
+Public Class ReaderDetectionTests
+    <Fact>
+    Public Sub ComPortAndUsbReadersAreDetectedOnlyWhileAttached()
+        For Each Device As String In Directory.GetFiles(App.DataPath, "*.usb")
+            File.Delete(Device)
+        Next
+        Dim ReaderFile As String = Path.GetTempFileName()
+        Assert.True(M5eControl.DetectReader(ReaderFile))
+        File.Delete(ReaderFile)
+        Assert.False(M5eControl.DetectReader(ReaderFile))
+        Dim SerialNumber As String = "unchanged"
+        Assert.False(M5eControl.DetectUSBReader(SerialNumber))
+        Assert.Equal("unchanged", SerialNumber)
+        Dim UsbReader As String = Path.Combine(App.DataPath, "FT0001.usb")
+        File.WriteAllText(UsbReader, PortalRun.Tag1 & " E2003412013AFF00")
+        Try
+            Assert.True(M5eControl.DetectUSBReader(SerialNumber))
+            Assert.Equal("FT0001", SerialNumber)
+            Using Run As New PortalRun("", USBMountPoint:=SerialNumber)
+                Assert.True(PortalRun.WaitFor(Function() Run.EpcCount() = 1))
+                Assert.Equal(PortalRun.Tag1, Run.Epcs(0))
+            End Using
+        Finally
+            File.Delete(UsbReader)
+        End Try
+    End Sub
 End Class
 
 Public Class ReaderHostFaultTests
@@ -28,6 +66,32 @@ Public Class ReaderHostFaultTests
         Using Unreachable As New PortalRun(PortalRun.Tag1 & " E2003412013AFF00", HostIP:="203.0.113.9")
             Assert.True(PortalRun.WaitFor(Function() Unreachable.LastState() = SystemManager.RunState.Fault))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub HostIPChangeMovesToFaultAndBackToRunning()
+        Using Run As New PortalRun("")
+            Assert.True(PortalRun.WaitFor(Function() Run.LastState() = SystemManager.RunState.Running))
+            App.Configuration.HostIP = "203.0.113.9"
+            Run.Manager.SetHostIPAddressChanged()
+            Assert.True(PortalRun.WaitFor(Function() Run.LastState() = SystemManager.RunState.Fault))
+            App.Configuration.HostIP = "127.0.0.1"
+            Run.Manager.SetHostIPAddressChanged()
+            Assert.True(PortalRun.WaitFor(Function() Run.LastState() = SystemManager.RunState.Running))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ProductionClearRestartsTheCountFromZero()
+        Using Run As New PortalRun("")
+            Assert.True(PortalRun.WaitFor(Function() Run.LastState() = SystemManager.RunState.Running))
+            Run.Manager.ProductionClear()
+            Assert.Equal(New Byte() {0, 0, 0, 0}, File.ReadAllBytes(PortalRun.CountFile))
+            File.WriteAllText(Run.ReaderFile, PortalRun.Tag1 & " E2003412013AFF00")
+            Assert.True(PortalRun.WaitFor(Function() Run.EpcCount() = 1))
+            Thread.Sleep(500)
+        End Using
+        Assert.Equal(New Byte() {0, 0, 0, 1}, File.ReadAllBytes(PortalRun.CountFile))
     End Sub
 
     <Fact>

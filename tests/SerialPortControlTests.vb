@@ -20,22 +20,22 @@ Public Class SerialPortControlTests
     Public Sub MissingPortIsEnabledDisabledAndShutDownWithSendFailing()
         Dim Statuses As New List(Of String)
         Dim Port As New RxProbe()
-            AddHandler Port.StatusChanged,
-                Sub(Sender, IsEnabled, IsOpen)
-                    SyncLock Statuses
-                        Statuses.Add(IsEnabled & "/" & IsOpen)
-                    End SyncLock
-                End Sub
-            Port.Start()
-            Port.EnablePort()
-            Assert.True(PortalRun.WaitFor(Function() Statuses.Count = 1, 5))
-            Assert.True(Port.IsEnabled)
-            Assert.False(Port.Send("ping"))
-            Port.DisablePort()
-            Assert.True(PortalRun.WaitFor(Function() Statuses.Count = 2, 5))
-            Assert.Equal(New String() {"True/False", "False/False"}, Statuses.ToArray())
-            Port.ShutDown(2000)
-            Assert.False(Port.IsRunning)
+        AddHandler Port.StatusChanged,
+            Sub(Sender, IsEnabled, IsOpen)
+                SyncLock Statuses
+                    Statuses.Add(IsEnabled & "/" & IsOpen)
+                End SyncLock
+            End Sub
+        Port.Start()
+        Port.EnablePort()
+        Assert.True(PortalRun.WaitFor(Function() Statuses.Count = 1, 5))
+        Assert.True(Port.IsEnabled)
+        Assert.False(Port.Send("ping"))
+        Port.DisablePort()
+        Assert.True(PortalRun.WaitFor(Function() Statuses.Count = 2, 5))
+        Assert.Equal(New String() {"True/False", "False/False"}, Statuses.ToArray())
+        Port.ShutDown(2000)
+        Assert.False(Port.IsRunning)
     End Sub
 
     <Fact>
@@ -43,17 +43,17 @@ Public Class SerialPortControlTests
         Dim Lines As New List(Of String)
         Dim Received As New List(Of Byte)
         Dim Port As New RxProbe()
-            AddHandler Port.LineRx, Sub(Sender, Line) Lines.Add(Line)
-            AddHandler Port.DataRx, Sub(Sender, Data, Count) Received.AddRange(Data.Take(Count))
-            Port.RxMode = SerialPortControl.PortRxMode.Line
-            Port.LineDelimiter = ControlChars.CrLf
-            Port.Receive("A" & vbCrLf & "B" & vbCrLf & "C")
-            Assert.Equal(New String() {"A", "B"}, Lines.ToArray())
-            Port.Receive(vbCrLf)
-            Assert.Equal(New String() {"A", "B", "C"}, Lines.ToArray())
-            Port.RxMode = SerialPortControl.PortRxMode.Byte
-            Port.Receive("xyz")
-            Assert.Equal(Encoding.UTF8.GetBytes("xyz"), Received.ToArray())
-            Assert.Equal(3, Lines.Count)
+        AddHandler Port.LineRx, Sub(Sender, Line) Lines.Add(Line)
+        AddHandler Port.DataRx, Sub(Sender, Data, Count) Received.AddRange(Data.Take(Count))
+        Port.RxMode = SerialPortControl.PortRxMode.Line
+        Port.LineDelimiter = ControlChars.CrLf
+        Port.Receive("A" & vbCrLf & "B" & vbCrLf & "C")
+        Assert.Equal(New String() {"A", "B"}, Lines.ToArray())
+        Port.Receive(vbCrLf)
+        Assert.Equal(New String() {"A", "B", "C"}, Lines.ToArray())
+        Port.RxMode = SerialPortControl.PortRxMode.Byte
+        Port.Receive("xyz")
+        Assert.Equal(Encoding.UTF8.GetBytes("xyz"), Received.ToArray())
+        Assert.Equal(3, Lines.Count)
     End Sub
 End Class

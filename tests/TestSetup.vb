@@ -18,13 +18,13 @@ Public Class PortalRun
     Public ReadOnly Epcs As New List(Of String)
     Public ReadOnly Manager As New SystemManager()
 
-    Public Sub New(ByVal TagLines As String, Optional ByVal StationIP As String = "127.0.0.1", Optional ByVal HostIP As String = "127.0.0.1")
+    Public Sub New(ByVal TagLines As String, Optional ByVal StationIP As String = "127.0.0.1", Optional ByVal HostIP As String = "127.0.0.1", Optional ByVal USBMountPoint As String = "")
         File.WriteAllText(ReaderFile, TagLines)
         HostControl.StationTableFile = Path.GetTempFileName()
         File.WriteAllText(HostControl.StationTableFile, "127.0.0.1, 7, Test Door" & Environment.NewLine)
         App.Configuration.StationIP = StationIP
         App.Configuration.HostIP = HostIP
-        App.Configuration.OptionsUSBMountPoint = ""
+        App.Configuration.OptionsUSBMountPoint = USBMountPoint
         App.Configuration.OptionsFriendlyMounPoint = ReaderFile
         App.Configuration.OptionsReaderPower = 20
         AddHandler Manager.StateChanged,

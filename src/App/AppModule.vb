@@ -7,7 +7,8 @@ Namespace App
     ''' Program-wide state: where the data lives and the station's configuration.
     ''' </summary>
     Public Module AppModule
-        ''' <summary>1 marks the first run of the program (ApplicationHost.IsInitialRun).</summary>
+        ''' <summary>1 marks the first run of the program (ApplicationHost.IsInitialRun): set when
+        ''' Configuration writes the missing configuration file with its defaults, else 0.</summary>
         Public DesignMode As Integer = 0
 
         Private ReadOnly mLock As New Object()
@@ -21,14 +22,17 @@ Namespace App
         End Property
 
         ''' <summary>Read from the configuration file on first use; the file is written with the
-        ''' defaults when it is missing.</summary>
+        ''' defaults when it is missing, and that marks the first run.</summary>
         Public ReadOnly Property Configuration As PortalConfiguration
             Get
                 SyncLock mLock
                     If mConfiguration Is Nothing Then
                         Dim Config As New PortalConfiguration()
                         Config.Initialize()
-                        If Not File.Exists(PortalConfiguration.FilePath) Then Config.Write()
+                        If Not File.Exists(PortalConfiguration.FilePath) Then
+                            Config.Write()
+                            DesignMode = 1
+                        End If
                         mConfiguration = Config
                     End If
                     Return mConfiguration

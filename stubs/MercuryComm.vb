@@ -1,6 +1,7 @@
 ' Device stand-in for the ThingMagic M5e reader (NorthernApex.RFID.ThingMagic.MercuryComm).
 ' The COM port names a text file that stands for the reader (a USB reader is "serial.usb" in the
-' program's folder, see FTDIUSBConnection): it is connected while that file exists, and each read returns the tags listed in it at that moment, one a line:
+' program's folder, see FTDIUSBConnection): it is connected while that file exists, and each
+' read returns the tags listed in it at that moment, one a line:
 '   EPC-hex TID-hex [antenna [rssi]]
 ' (TID as hex words, 4 digits each, optionally comma-separated).
 Imports NorthernApex.RFID.ThingMagic.FTDI

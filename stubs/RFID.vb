@@ -132,12 +132,9 @@ Namespace NorthernApex.RFID.ThingMagic.FTDI
 
         ''' <summary>The first attached device, in ordinal order of the file names.</summary>
         Public Shared Function GetFirstAvailableDevice(ByVal VendorId As UInteger, ByRef Device As FTDI.DeviceInfo) As Boolean
-            Dim Names As New List(Of String)
-            For Each FilePath As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*" & DeviceExtension)
-                Names.Add(Path.GetFileName(FilePath))
-            Next
-            Names.Sort(StringComparer.Ordinal)
-            Device = If(Names.Count = 0, Nothing, New FTDI.DeviceInfo With {.SerialNumber = Path.GetFileNameWithoutExtension(Names(0))})
+            Dim Files() As String = Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*" & DeviceExtension)
+            Array.Sort(Files, StringComparer.Ordinal)
+            Device = If(Files.Length = 0, Nothing, New FTDI.DeviceInfo With {.SerialNumber = Path.GetFileNameWithoutExtension(Files(0))})
             Return Device IsNot Nothing
         End Function
 

@@ -28,4 +28,30 @@ Public Class AppTests
         Assert.Contains("<OptionsUSBMountPoint>FT1234AB</OptionsUSBMountPoint>", File.ReadAllText(Path.Combine(App.DataPath, "VisibilityPortalConfig.xml")))
         App.Configuration.Write()
     End Sub
+
+    <Fact>
+    Public Sub OnlyTheRunThatFindsNoConfigurationIsTheInitialRun()
+        File.Delete(App.PortalConfiguration.FilePath)
+        Try
+            Assert.True(IsInitialRunInFreshDomain())
+            Assert.False(IsInitialRunInFreshDomain())
+        Finally
+            App.Configuration.Write()
+        End Try
+    End Sub
+
+    Private Shared Function IsInitialRunInFreshDomain() As Boolean
+        Dim Domain As AppDomain = AppDomain.CreateDomain("FreshRun", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            Domain.DoCallBack(AddressOf UseConfiguration)
+            Return CBool(Domain.GetData("IsInitialRun"))
+        Finally
+            AppDomain.Unload(Domain)
+        End Try
+    End Function
+
+    Private Shared Sub UseConfiguration()
+        Dim Config As App.PortalConfiguration = App.Configuration
+        AppDomain.CurrentDomain.SetData("IsInitialRun", ApplicationHost.IsInitialRun())
+    End Sub
 End Class

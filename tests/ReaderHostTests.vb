@@ -48,6 +48,13 @@ Public Class ReaderDetectionTests
             Using Run As New PortalRun("", USBMountPoint:=SerialNumber)
                 Assert.True(PortalRun.WaitFor(Function() Run.EpcCount() = 1))
                 Assert.Equal(PortalRun.Tag1, Run.Epcs(0))
+                Dim ReaderLost As Boolean = False
+                AddHandler Run.Manager.EventProcessed,
+                    Sub(Mgr, State, Ev)
+                        If Ev.EventCode = SystemManager.SysEventCode.RFIDStatusChanged AndAlso Not CBool(Ev.Data) Then ReaderLost = True
+                    End Sub
+                File.Delete(UsbReader)
+                Assert.True(PortalRun.WaitFor(Function() ReaderLost))
             End Using
         Finally
             File.Delete(UsbReader)

@@ -8,7 +8,7 @@ Namespace App
     ''' </summary>
     Public Module AppModule
         ''' <summary>1 marks the first run of the program (ApplicationHost.IsInitialRun): set when
-        ''' Configuration writes the missing configuration file with its defaults, else 0.</summary>
+        ''' Configuration finds no configuration file, else 0.</summary>
         Public DesignMode As Integer = 0
 
         Private ReadOnly mLock As New Object()
@@ -21,18 +21,15 @@ Namespace App
             End Get
         End Property
 
-        ''' <summary>Read from the configuration file on first use; the file is written with the
-        ''' defaults when it is missing, and that marks the first run.</summary>
+        ''' <summary>Read from the configuration file on first use; a missing file marks the first
+        ''' run, and Initialize writes it with the defaults.</summary>
         Public ReadOnly Property Configuration As PortalConfiguration
             Get
                 SyncLock mLock
                     If mConfiguration Is Nothing Then
+                        If Not File.Exists(PortalConfiguration.FilePath) Then DesignMode = 1
                         Dim Config As New PortalConfiguration()
                         Config.Initialize()
-                        If Not File.Exists(PortalConfiguration.FilePath) Then
-                            Config.Write()
-                            DesignMode = 1
-                        End If
                         mConfiguration = Config
                     End If
                     Return mConfiguration

@@ -724,8 +724,7 @@ done:
             End If
 
 
-            ' This is raised with the result on both success and failure. The USB path below does
-            ' not raise it.
+            ' This is raised with the result on both success and failure.
             RaiseEvent ConnectionStatusChanged(Me.mMercuryComm.IsConnected)
 
 
@@ -766,6 +765,7 @@ done:
 
 done:
 
+            RaiseEvent ConnectionStatusChanged(Me.mMercuryComm.IsConnected)
 
             If (Me.mMercuryComm.IsConnected = False) Then
                 Return "Unable to connect to RFID Reader"

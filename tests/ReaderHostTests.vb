@@ -13,6 +13,10 @@ Public Class ReaderHostTests
             Assert.Equal(SystemManager.RunState.Running, Run.LastState())
             Run.Epcs.Sort()
             Assert.Equal(New String() {PortalRun.Tag1, PortalRun.Tag2}, Run.Epcs.ToArray())
+            ' A stop is confirmed only once the reader thread has handled it, within the default wait.
+            Assert.False(M5eControl.Create().StopReadTagWithWait(100))
+            Assert.True(Run.Manager.M5eCtrl.StopReadTagWithWait())
+            Assert.True(Run.Manager.M5eCtrl.StopReadTagWithWait())
         End Using
     End Sub
 

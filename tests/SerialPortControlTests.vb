@@ -11,7 +11,10 @@ Public Class SerialPortControlTests
         End Sub
 
         Public Sub Receive(ByVal Text As String)
-            Dim Data() As Byte = Encoding.UTF8.GetBytes(Text)
+            Receive(Encoding.UTF8.GetBytes(Text))
+        End Sub
+
+        Public Sub Receive(ByVal Data() As Byte)
             ProcessRxData(Data, Data.Length)
         End Sub
     End Class
@@ -51,9 +54,14 @@ Public Class SerialPortControlTests
         Assert.Equal(New String() {"A", "B"}, Lines.ToArray())
         Port.Receive(vbCrLf)
         Assert.Equal(New String() {"A", "B", "C"}, Lines.ToArray())
+        ' A character whose bytes arrive in two reads is rebuilt.
+        Dim Accented() As Byte = Encoding.UTF8.GetBytes(ChrW(233) & vbCrLf)
+        Port.Receive(Accented.Take(1).ToArray())
+        Port.Receive(Accented.Skip(1).ToArray())
+        Assert.Equal(New String() {"A", "B", "C", ChrW(233)}, Lines.ToArray())
         Port.RxMode = SerialPortControl.PortRxMode.Byte
         Port.Receive("xyz")
         Assert.Equal(Encoding.UTF8.GetBytes("xyz"), Received.ToArray())
-        Assert.Equal(3, Lines.Count)
+        Assert.Equal(4, Lines.Count)
     End Sub
 End Class

@@ -405,6 +405,8 @@ Namespace Visibility_Portal_RG
         ''' </summary>
         Public Function StopReadTagWithWait(Optional ByVal Timeout_ms As Integer = 1500) As Boolean
             Dim bRet As Boolean = False
+            ' A signal left by an earlier stop must not count for this one.
+            Me.mReadTagStopped.Reset()
             Me.StopReadTag()
 
 
@@ -486,9 +488,10 @@ Namespace Visibility_Portal_RG
                 Try
 
 
-                    ' Each pass first blocks up to 5 seconds on StopEvent. When it is set, polling
-                    ' is disabled and the loop ends after this pass.
-                    If (Me.StopEvent.WaitOne(5000, False)) Then
+                    ' Each pass first checks StopEvent, waiting up to 5 seconds only while no
+                    ' reader is connected. When it is set, polling is disabled and the loop ends
+                    ' after this pass.
+                    If (Me.StopEvent.WaitOne(If(Me.IsConnected, 0, 5000), False)) Then
                         bStopped = True
                         Me.mPollReaderEvent.Reset()
                         Continue Do
@@ -882,7 +885,7 @@ done:
             If (bRet) Then
 
 
-                bRet = Me.mMercuryComm.SetProtocolConfiguration(ProtocolValue.Gen2, CType(&H12, Byte), Nothing, CType(4, Byte))
+                bRet = Me.mMercuryComm.SetProtocolConfiguration(ProtocolValue.Gen2, CType(&H12, Byte), Nothing, Me.mGen2StartingQ)
 
 
             End If
@@ -1187,6 +1190,7 @@ done:
 
             Catch ex As Exception
                 bRet = False
+                If (mercCmmHelper IsNot Nothing) Then mercCmmHelper.Dispose()
             End Try
             Return bRet
         End Function

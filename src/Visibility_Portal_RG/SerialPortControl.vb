@@ -32,6 +32,8 @@ Public Class SerialPortControl
 
     'Encoding used to convert between bytes and characters
     Protected mEncoding As Encoding = Encoding.UTF8
+    'Decoder of mEncoding; it keeps the first bytes of a character split between two reads
+    Protected mDecoder As Decoder = mEncoding.GetDecoder()
 
     'Indicates what mode the port will process received data in
     Public Enum PortRxMode
@@ -157,9 +159,10 @@ Public Class SerialPortControl
             Return mEncoding
         End Get
         Set(ByVal Value As Encoding)
-            ' Rejected because GetBytes and GetString are called on it without a check.
+            ' Rejected because GetBytes and GetDecoder are called on it without a check.
             If Value Is Nothing Then Throw New ArgumentNullException("Encoding")
             mEncoding = Value
+            mDecoder = Value.GetDecoder()
         End Set
     End Property
 
@@ -385,7 +388,7 @@ Public Class SerialPortControl
                 Dim NumBytesRead As Integer = mSerialPort.Read(Data, 0, ByteCount)
 
                 'Process received data (default is to OnDataRx event to notify users)
-                ProcessRxData(Data, ByteCount)
+                ProcessRxData(Data, NumBytesRead)
             End If
 
         Catch ex As Exception
@@ -410,8 +413,9 @@ Public Class SerialPortControl
         Try
             ' Text left after the last delimiter on an earlier read is put in front of the new
             ' data, so a line split across several DataReceived events is rebuilt before
-            ' splitting.
-            Dim Str As String = mPartialLine & mEncoding.GetString(Data, 0, Count)
+            ' splitting. The decoder does the same for a character split between two reads.
+            Dim Chars(mDecoder.GetCharCount(Data, 0, Count) - 1) As Char
+            Dim Str As String = mPartialLine & New String(Chars, 0, mDecoder.GetChars(Data, 0, Count, Chars, 0))
 
             If Str IsNot Nothing Then
                 'Return if empty string

@@ -652,8 +652,9 @@ Public Class SystemManager
     ''' away, so a restart can read it back.
     ''' </summary>
     Protected Sub HandleTagRead(ByVal TagObs As Omega.TagObservation)
-		' mStation is assigned by HandleAuthChange when the station logs on.
-		TagObs.StationNumber = mStation.StationNum
+		' mStation is assigned by HandleAuthChange when the station logs on; until then the
+		' observation keeps its own station number.
+		If mStation IsNot Nothing Then TagObs.StationNumber = mStation.StationNum
 		If (mHostCtrl.ReportTagObservation(TagObs)) Then
 			' A successful report proves the host is reachable again, so Fault returns to Running.
 			If mCurState = RunState.Fault Then RequestStateChange(RunState.Running)
@@ -728,6 +729,7 @@ Public Class SystemManager
             Return True
 
         Catch ex As Exception
+            Log(ProdCountFilePath)
             UTracer.Break()
         End Try
 

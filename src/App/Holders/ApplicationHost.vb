@@ -30,8 +30,10 @@ Friend NotInheritable Class ApplicationHost
 
     Public Shared Sub RunGuarded()
         Try
-            If Instance.MainForm Is Nothing OrElse Not Instance.MainForm.IsDisposed Then
-                Dim dg = MessageBox.Show("Are you sure you want to exit the application?")
+            ' Asked once, on the UI thread; a call from another thread asks when it re-enters below.
+            If Instance.MainForm Is Nothing OrElse Not (Instance.MainForm.IsDisposed OrElse Instance.MainForm.InvokeRequired) Then
+                Dim dg = MessageBox.Show("Are you sure you want to exit the application?", "", MessageBoxButtons.YesNo)
+                If dg <> DialogResult.Yes Then Exit Sub
             End If
 
             If Instance.MainForm IsNot Nothing Then

@@ -209,7 +209,7 @@ Public Class SystemManager
     Private Shared mProdCountData(3) As Byte
 #End Region
 
-#Region "Public Inteface"
+#Region "Public Interface"
     Public ReadOnly Property M5eCtrl As M5eControl
         Get
             Return mReaderCtrl
@@ -267,7 +267,7 @@ Public Class SystemManager
 					Continue Do
 				End If
 
-				Dim WaitIdx As Integer = WaitHandle.WaitAny(EventWaitHndls, WakeUpInterval_ms, False)
+				WaitHandle.WaitAny(EventWaitHndls, WakeUpInterval_ms, False)
 
 			Catch ex As Exception
 				Log(LogLevel.Error, My.Resources.fmtStr_ThreadLoopErr, ex)
@@ -304,7 +304,7 @@ Public Class SystemManager
         If mHostCtrl IsNot Nothing Then
             mHostCtrl.UpdateStatus(True, True, True)
 
-			Dim IsDisconnected As Boolean = mHostCtrl.Disconnect(1000)
+			mHostCtrl.Disconnect(1000)
 
 			RemoveHandler mHostCtrl.ConnectionStatusChanged, AddressOf mHostCtrl_ConnectionStatusChanged
 		End If
@@ -488,7 +488,7 @@ Public Class SystemManager
 			Select Case mCurState
 				Case RunState.Startup
 				Case RunState.Idle
-					Dim IsPoweredOff As Boolean = mReaderCtrl.DoPowerOffRepeaterRd(0)
+					mReaderCtrl.DoPowerOffRepeaterRd(0)
 
 				Case RunState.Running
 					mHostCtrl.UpdateStatus(False, False, False)
@@ -517,7 +517,7 @@ Public Class SystemManager
 				Case RunState.Idle
 
 				Case RunState.Running
-					Dim IsPoweredOff As Boolean = mReaderCtrl.DoPowerOffRepeaterRd(0)
+					mReaderCtrl.DoPowerOffRepeaterRd(0)
 
 				Case RunState.ReaderFault, RunState.Fault
 			End Select
@@ -534,7 +534,7 @@ Public Class SystemManager
     End Sub
 
     Private Overloads Sub PostSysEvent(ByVal [Event] As SysEvent)
-        Dim QRet As Boolean = mSysEventQueue.Enqueue([Event])
+        mSysEventQueue.Enqueue([Event])
     End Sub
 #End Region
 
@@ -660,8 +660,7 @@ Public Class SystemManager
 			If mCurState = RunState.Fault Then RequestStateChange(RunState.Running)
 
 			mCurProdCount += 1
-			Dim TagData As Omega.OMEGA128 = TryCast(TagObs.Tag, Omega.OMEGA128)
-			Dim IsWritten As Boolean = WriteProductionCount(mCurProdCount)
+			WriteProductionCount(mCurProdCount)
 		Else
 			' A rejected report moves to Fault only when the host is not connected. A rejection
 			' while connected changes nothing.

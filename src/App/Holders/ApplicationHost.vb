@@ -40,19 +40,19 @@ Friend NotInheritable Class ApplicationHost
                 If Instance.MainForm.InvokeRequired Then
                     ' Re-enters this method on the UI thread; Exit Sub stops the calling thread
                     ' from also closing the form.
-                    Dim result = Instance.MainForm.Invoke(New MethodInvoker(AddressOf RunGuarded))
+                    Instance.MainForm.Invoke(New MethodInvoker(AddressOf RunGuarded))
                     Exit Sub
                 Else
                     Instance.MainForm.Close()
                 End If
             End If
         Catch ex As Exception
-            Dim dg = MessageBox.Show(My.Resources.ERROR_EXIT & ex.Message)
+            MessageBox.Show(My.Resources.ERROR_EXIT & ex.Message)
         End Try
     End Sub
 
     Public Shared Function IsInitialRun() As Boolean
-        Return CLng(DesignMode) = 1
+        Return DesignMode = 1
     End Function
 
     Public Shared Sub ApplyFormDefaults(ByVal _Form As Form)

@@ -201,7 +201,7 @@ Namespace Visibility_Portal_RG
         Protected Const MIN_WAKEUP_INTERVAL_MS As Integer = 10000
         Protected Const MAX_WAKEUP_INTERVAL_MS As Integer = 60000
         Protected Const DEFAULT_WAKEUP_INTERVAL_MS As Integer = 60000
-        Protected mWakeupInterval As Integer = 60000
+        Protected mWakeupInterval As Integer = DEFAULT_WAKEUP_INTERVAL_MS
         Protected mMercuryComm As New MercuryComm
         Protected mReaderSerialNumber As String
         Protected mComPort As String = ""
@@ -274,7 +274,7 @@ Namespace Visibility_Portal_RG
         ''' </summary>
         Public ReadOnly Property IsConnected() As Boolean
             Get
-                Return If(Me.mMercuryComm IsNot Nothing AndAlso Me.mMercuryComm.IsConnected, True, False)
+                Return Me.mMercuryComm IsNot Nothing AndAlso Me.mMercuryComm.IsConnected
 
 
             End Get
@@ -289,16 +289,12 @@ Namespace Visibility_Portal_RG
                 Return Me.mUseMultiAntenna
             End Get
             Set(ByVal value As Boolean)
-                Dim bCallReset As Boolean = False
-
-
                 If (Me.mUseMultiAntenna <> value) Then
                     Me.mUseMultiAntenna = value
 
 
-                    ' ManualResetEvent.Set returns True when the signal was set. ThreadMain picks
-                    ' up the change on its next connected pass.
-                    bCallReset = Me.mConfigurationChangeEvent.Set()
+                    ' ThreadMain picks up the change on its next connected pass.
+                    Me.mConfigurationChangeEvent.Set()
 
 
                 End If
@@ -565,7 +561,7 @@ Namespace Visibility_Portal_RG
 
             Loop Until bStopped = True
 
-            ' Thread is terminiting
+            ' Thread is terminating
             Me.StopReader()
             RaiseEvent StatusChange(Me, CtrlState.Stopped)
         End Sub
@@ -1166,7 +1162,7 @@ done:
             If (device IsNot Nothing) Then ' Update the serial Number (let the user know).
                 SerialNumber = device.SerialNumber
             End If
-            Return ((device Is Nothing) = False)
+            Return device IsNot Nothing
         End Function
         ''' <summary>
         ''' This opens a temporary connection only to test for a reader and then disposes it. Any

@@ -18,7 +18,7 @@ Public Class frmEnterPassword
     End Property
 
 #End Region
-    'forces user input validation...or makes the OK button do action or not...based on user inout.
+    'forces user input validation...or makes the OK button do action or not...based on user input.
     Private _formValidator As NorthernApex.Windows.Forms.FormValidator
     Private _panelInput As Microsoft.Ink.TextInput.TextInputPanel
 #Region "Constructor"

@@ -19,7 +19,7 @@ Public Class frmMain
     Private ReadOnly tsConstTimeToKeepTag As TimeSpan = TimeSpan.FromSeconds(3)
 
     ''' <summary>
-    ''' System Manager instnace for this station
+    ''' System Manager instance for this station
     ''' </summary>
     ''' <remarks></remarks>
     Private Shared mySysMgr As SystemManager
@@ -224,11 +224,10 @@ Public Class frmMain
 #Region "Update UI Fields"
 
     Private Sub UpdateCoreStatus(CoreOnline As Boolean)
-        Dim IsOnline As Boolean = CoreOnline
         Dim MsgText As String
         Dim NumberOfTags As Integer = 0
 
-        MsgText = String.Format("CORE: {0}", If(IsOnline, "Online", "Offline"))
+        MsgText = String.Format("CORE: {0}", If(CoreOnline, "Online", "Offline"))
 
         If (NumberOfTags > 0) Then
             MsgText = MsgText & String.Format(" - {0}", NumberOfTags)
@@ -237,8 +236,8 @@ Public Class frmMain
         CoreStatusLabel.Text = MsgText
 
         ' Green if all is well, red otherwise
-        CoreStatusLabel.ForeColor = If(IsOnline, Color.Black, Color.White)
-        CoreStatusLabel.BackColor = If(IsOnline, Color.Green, Color.DarkRed)
+        CoreStatusLabel.ForeColor = If(CoreOnline, Color.Black, Color.White)
+        CoreStatusLabel.BackColor = If(CoreOnline, Color.Green, Color.DarkRed)
 
     End Sub
 
@@ -277,14 +276,13 @@ Public Class frmMain
             Return
         End If
 
-        Dim whereTo As Boolean = (Accepted = True)
         Dim optionsForm As frmOptions
         Dim friendlymountpointname As String
         Dim fullmountpointname As String
         Dim readerpower As Double
         Dim globalrfidtags As Boolean
 
-        optionsForm = New frmOptions(whereTo, mySysMgr.M5eCtrl)
+        optionsForm = New frmOptions(Accepted, mySysMgr.M5eCtrl)
 
         Try
             readerpower = App.Configuration.OptionsReaderPower
@@ -293,7 +291,7 @@ Public Class frmMain
             friendlymountpointname = App.Configuration.OptionsFriendlyMounPoint
             fullmountpointname = App.Configuration.OptionsUSBMountPoint
 
-            Dim Result As DialogResult = optionsForm.ShowDialog()
+            optionsForm.ShowDialog()
 
             If String.Compare(fullmountpointname, App.Configuration.OptionsUSBMountPoint, True) <> 0 Then
                 mySysMgr.SetRFIDConfigurationChanged()
@@ -401,13 +399,13 @@ Public Class frmMain
         UpdateGuiForState(newState)
     End Sub
 
-    Private Sub mySysMgr_EventProcessed(asystate As SystemManager.RunState, syse As SystemManager.SysEvent)
+    Private Sub mySysMgr_EventProcessed(state As SystemManager.RunState, syse As SystemManager.SysEvent)
         Select Case syse.EventCode
             Case SystemManager.SysEventCode.AuthenticationChanged
                 HandleAuthChange(CType(syse.Data, AuthenticationReply))
 
             Case SystemManager.SysEventCode.StationLogOnChanged
-                HandlStationLogOnChange(CType(syse.Data, Station))
+                HandleStationLogOnChange(CType(syse.Data, Station))
 
             Case SystemManager.SysEventCode.TagObserved
                 HandleTagObserved(CType(syse.Data, TagObservation))
@@ -420,7 +418,7 @@ Public Class frmMain
         End Select
     End Sub
 
-    Private Sub mySysMgr_EventFailed(asystate As SystemManager.RunState, syse As SystemManager.SysEvent, err As String)
+    Private Sub mySysMgr_EventFailed(state As SystemManager.RunState, syse As SystemManager.SysEvent, err As String)
     End Sub
 
     Private Sub UpdateGuiForState(state As SystemManager.RunState)
@@ -449,7 +447,7 @@ Public Class frmMain
         End If
     End Sub
 
-    Protected Sub HandlStationLogOnChange(StnReply As Station)
+    Protected Sub HandleStationLogOnChange(StnReply As Station)
         If (StnReply.IsAnonymous) Then
         Else
             ShowStationNumber(String.Format("{0} - {1}", StnReply.StationNum.ToString, StnReply.Name))

@@ -477,7 +477,6 @@ Namespace Visibility_Portal_RG
             Dim nWaitRet As Integer = WaitHandle.WaitTimeout
             Dim aryWaitHandles() As WaitHandle = New WaitHandle() {Me.StopEvent, Me.mCommandQueue.WaitHandle, Me.mPollReaderEvent}
             Dim bStopped As Boolean = False
-            Dim nWakeupInterval As Integer = M5eControl.DEFAULT_WAKEUP_INTERVAL_MS
 
 
             Do
